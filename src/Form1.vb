@@ -125,6 +125,7 @@ Public Class Form1
         Static processID As Integer = GetWindowThreadProcessId(Me.Handle, Nothing)
 
         Static before As IntPtr = IntPtr.Zero
+        Static attached As Integer = 0
         Dim current As IntPtr = GetForegroundWindow()
 
         If current = Me.Handle AndAlso before <> IntPtr.Zero Then
@@ -133,8 +134,10 @@ Public Class Form1
 
             Dim X As Integer = GetWindowThreadProcessId(current, Nothing)
             ' Joins this thread's input to the new foreground window's thread, which lets the
-            ' later SetForegroundWindow call return focus to it.
+            ' later SetForegroundWindow call return focus to it, after leaving the last one's.
+            If attached <> 0 Then AttachThreadInput(processID, attached, False)
             Dim success As Boolean = AttachThreadInput(processID, X, True)
+            attached = X
             before = current
         End If
     End Sub
@@ -196,6 +199,7 @@ End Class
 
 Public Class ExButton
     Inherits System.Windows.Forms.Button
+    Private OwnFont As Font
     Public Sub New()
         ' Clicking the button does not move the focus onto it.
         Me.SetStyle(ControlStyles.Selectable, False)
@@ -204,7 +208,11 @@ Public Class ExButton
         ' The font is half the shorter side, in points. For example, 60 px high at 96 DPI is 45
         ' pt, so the font is 22.5 pt.
         Dim FontSize As Single = CType(IIf(Me.Height < Me.Width, Me.PixelsToPoints(Me.Height, True), Me.PixelsToPoints(Me.Width, False)), Single)
+        Dim OldFont As Font = OwnFont
         Me.Font = New Font(Me.Font.Name, FontSize * 0.5!)
+        ' The font of the last resize is freed once the button no longer holds it.
+        OwnFont = Me.Font
+        If OldFont IsNot Nothing AndAlso OldFont IsNot OwnFont Then OldFont.Dispose()
         MyBase.OnResize(e)
     End Sub
     Private Function PixelsToPoints(ByVal Pixels As Single, ByVal fVertical As Boolean) As Single
