@@ -122,7 +122,7 @@ Public Class Form1
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         '前面に留めるため
 
-        Static processID As Integer = GetWindowThreadProcessId(Me.Handle, Nothing)
+        Static threadID As Integer = GetWindowThreadProcessId(Me.Handle, Nothing)
 
         Static before As IntPtr = IntPtr.Zero
         Static attached As Integer = 0
@@ -132,12 +132,12 @@ Public Class Form1
             SetForegroundWindow(before)
         ElseIf current <> before Then
 
-            Dim X As Integer = GetWindowThreadProcessId(current, Nothing)
+            Dim currentThreadID As Integer = GetWindowThreadProcessId(current, Nothing)
             ' Joins this thread's input to the new foreground window's thread, which lets the
             ' later SetForegroundWindow call return focus to it, after leaving the last one's.
-            If attached <> 0 Then AttachThreadInput(processID, attached, False)
-            Dim success As Boolean = AttachThreadInput(processID, X, True)
-            attached = X
+            If attached <> 0 Then AttachThreadInput(threadID, attached, False)
+            AttachThreadInput(threadID, currentThreadID, True)
+            attached = currentThreadID
             before = current
         End If
     End Sub
