@@ -5,11 +5,11 @@ Imports System.Runtime.InteropServices
 Public Class Form1
     Private Class Key
         Private _Text As String
-        Private _Key As Object
+        Private _Code As Object
 
-        Public Sub New(ByVal Text As String, ByVal Key As Object)
+        Public Sub New(ByVal Text As String, ByVal Code As Object)
             _Text = Text
-            _Key = Key
+            _Code = Code
         End Sub
 
         Public ReadOnly Property Text() As String
@@ -20,7 +20,7 @@ Public Class Form1
 
         Public ReadOnly Property Code() As Object
             Get
-                Return _Key
+                Return _Code
             End Get
         End Property
     End Class
